@@ -17,11 +17,9 @@ Public Class POSFrontReportForBackOffice
     ''' builders, before any module reads clsUtilData.
     ''' </summary>
     Private Shared Sub InitialFrontUtilVariable(ByVal dbUtil As CDBUtil, ByVal objCnn As MySqlConnection, ByVal shopID As Integer, ByVal staffID As Integer, ByVal langID As Integer)
-        ' The shop, computer, date and staff settings are loaded only when the shop differs
-        ' from the one loaded last. A later call for the same shop with another staffID does
-        ' not call SetStaffDetail again, so the earlier staff and computer settings stay in
-        ' place.
-        If clsUtilData.POSShopID <> shopID Then
+        ' The shop, computer, date and staff settings are loaded only when the shop or the
+        ' staff differs from the one loaded last.
+        If clsUtilData.POSShopID <> shopID OrElse clsUtilData.POSStaffData Is Nothing OrElse clsUtilData.POSStaffData.StaffID <> staffID Then
             ' The computer ID is looked up first because the two setters below take it as an
             ' argument.
             Dim computerID As Integer = ReportSQL.GetComputerIDFromComputerAccess(dbUtil, objCnn, shopID)

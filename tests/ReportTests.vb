@@ -37,6 +37,9 @@ Public Class ReportTests
         Assert.DoesNotContain("Voucher", lines)
         Assert.True(resultList(0).IsBold AndAlso resultList(0).IsHeader)
         Assert.Equal(FrontReportForBackOffice_Data.ReportLineType.LineType_AccrossPage, resultList.Last.LineType)
+        ' The same shop for another staff: that staff prints it, and an unknown one fails.
+        Assert.Contains("Print By||Ben", Text(Report.Session_EndDaySessionReportList(dbUtil, conn, 1, 2, 1, startDate, endDate, resultList, resultText)))
+        Assert.False(Report.Session_EndDaySessionReportList(dbUtil, conn, 1, 99, 1, startDate, endDate, resultList, resultText))
     End Sub
 
     <Fact>
