@@ -81,13 +81,13 @@ Public Class POSFrontReportForBackOffice
             sessionModule.SetSessionReportProperty(True, clsUtilData.POSCurrentDate)
 
             exceptText = "Create List For End Day Report"
-            Dim listOfPrintSesionData As List(Of POSSessionModule.PrintSession_Data) = sessionModule.CreateAllSessionInOneDayListForBackOfficeReport(startSessionDate, endSessionDate, clsUtilData.POSStaffData, saleAndStockOnlyType)
+            Dim listOfPrintSessionData As List(Of POSSessionModule.PrintSession_Data) = sessionModule.CreateAllSessionInOneDayListForBackOfficeReport(startSessionDate, endSessionDate, clsUtilData.POSStaffData, saleAndStockOnlyType)
 
             exceptText = "Convert Print Session List To Report Data List"
             ' A new list replaces whatever the caller passed in; lines are never appended to
             ' an existing list.
             resultList = New List(Of FrontReportForBackOffice_Data)
-            For Each printSessionData In listOfPrintSesionData
+            For Each printSessionData In listOfPrintSessionData
                 Dim lineType As FrontReportForBackOffice_Data.ReportLineType
                 Select Case printSessionData.LineType
                     Case POSSessionModule.PrintSession_Data.SessionLineType.LineType_AccrossPage
