@@ -29,15 +29,9 @@ Public Class POSFrontReportForBackOffice
             clsUtilData.SetShopPropertyAndOperateTimeVAT(dbUtil, objCnn, shopID, computerID)
             clsUtilData.SetStaffDetail(dbUtil, objCnn, staffID)
         End If
-        Dim isNotFoundPOSLanguage As Boolean = False
         ' The language table is loaded when it is Nothing or has no rows. Once it holds rows
         ' it is kept for all later calls, whatever the shop.
-        If dtPOSLanguage Is Nothing Then
-            isNotFoundPOSLanguage = True
-        ElseIf dtPOSLanguage.Rows.Count = 0 Then
-            isNotFoundPOSLanguage = True
-        End If
-        If isNotFoundPOSLanguage = True Then
+        If dtPOSLanguage Is Nothing OrElse dtPOSLanguage.Rows.Count = 0 Then
             SetLanguageXMLFileFromTabletWebService(dbUtil, objCnn)
         End If
         ' This is set on every call, even when the shop settings are reused, so each report
